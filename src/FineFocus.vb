@@ -44,7 +44,9 @@ Public Class FineFocus
 #End Region
 
 #Region "----- Déclarations des fonctions DLL -----"
-    Private Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Integer)
+    Private Sub Sleep(ByVal dwMilliseconds As Integer)
+        System.Threading.Thread.Sleep(dwMilliseconds)
+    End Sub
 #End Region
 
 #Region "Processus lors du chargement de la fenetre "

@@ -43,4 +43,14 @@ Namespace My
             End Get
         End Property
     End Class
+
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute()> _
+    Friend Module MySettingsProperty
+
+        Friend ReadOnly Property Settings() As Global.FineFocus.My.MySettings
+            Get
+                Return Global.FineFocus.My.MySettings.Default
+            End Get
+        End Property
+    End Module
 End Namespace
