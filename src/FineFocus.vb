@@ -98,7 +98,7 @@ Public Class FineFocus
     Private Sub CalcLabelThread()
         Do
             Sleep(3)
-            CalcLabelPilote()
+            Me.Invoke(New MethodInvoker(AddressOf CalcLabelPilote)) ' only the window's thread touches its controls
         Loop
     End Sub
 
