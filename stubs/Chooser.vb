@@ -9,7 +9,7 @@ Namespace Utilities
 
         Public Function Choose(ByVal currentID As String) As String
             Dim f As New Form With {.Text = "Choix du pilote ASCOM " & DeviceType, .FormBorderStyle = FormBorderStyle.FixedDialog, .MaximizeBox = False,
-                                    .MinimizeBox = False, .ClientSize = New Drawing.Size(256, 130), .StartPosition = FormStartPosition.CenterParent}
+                                    .MinimizeBox = False, .ClientSize = New Drawing.Size(256, 130), .StartPosition = FormStartPosition.CenterScreen}
             Dim liste As New ListBox With {.Name = "Pilotes", .Location = New Drawing.Point(8, 8), .Size = New Drawing.Size(240, 80)}
             If DeviceType = "Focuser" Then liste.Items.Add(DriverAccess.Focuser.SimID)
             liste.SelectedItem = currentID

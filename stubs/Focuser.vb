@@ -97,7 +97,7 @@ Namespace DriverAccess
 
         Public Sub SetupDialog()
             Dim f As New Form With {.Text = SimID, .FormBorderStyle = FormBorderStyle.FixedDialog, .MaximizeBox = False, .MinimizeBox = False,
-                                    .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink, .StartPosition = FormStartPosition.CenterParent}
+                                    .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink, .StartPosition = FormStartPosition.CenterScreen}
             Dim t As New TableLayoutPanel With {.ColumnCount = 2, .AutoSize = True, .Padding = New Padding(8)}
             Dim abs As New CheckBox With {.Name = "Absolute", .Text = "Absolu", .Checked = FAbsolute, .AutoSize = True}
             t.Controls.Add(abs) : t.SetColumnSpan(abs, 2)
