@@ -9,6 +9,8 @@ Public Class FineFocusTests
     Private F As Global.FineFocus.FineFocus
 
     Private Sub Ouvrir(ByVal driver As String)
+        ' As under a debugger, a control touched from another thread than the window's throws.
+        Control.CheckForIllegalCrossThreadCalls = True
         Registry.SetValue(Cle, "Driver", driver)
         Registry.SetValue(Cle, "LastSens", "0")
         F = New Global.FineFocus.FineFocus()
