@@ -81,8 +81,8 @@ Public Class FineFocus
 #Region "Processus lors de la fermeture de la fenetre"
     Private Sub Fenetre_FormClosed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.FormClosed
         Try
-            trdFocus.Abort(0)
-            trdRefresh.Abort(0)
+            If Not trdFocus Is Nothing Then trdFocus.Abort(0)
+            If Not trdRefresh Is Nothing Then trdRefresh.Abort(0)
             FocuserLink = False
             Focuser.Dispose()
         Catch ex As Exception
@@ -180,6 +180,7 @@ Public Class FineFocus
             trdFocus.Abort()
             trdRefresh.Abort()
             FocuserLink = False
+            Focuser.Dispose()
             Focuser = Nothing
         End If
         CalcLabelPilote()
@@ -187,6 +188,7 @@ Public Class FineFocus
 
     Private Sub Connecter()
         Cursor.Current = Cursors.WaitCursor
+        If Not Focuser Is Nothing Then Focuser.Dispose()
         Focuser = Nothing
 
         If DeviceID <> "" Then
@@ -228,6 +230,7 @@ Public Class FineFocus
         If DeviceID = "" Then DeviceID = Sauve
 
         Try
+            If Not Focuser Is Nothing Then Focuser.Dispose()
             Focuser = Nothing
             Focuser = New ASCOM.DriverAccess.Focuser(DeviceID)
             Microsoft.Win32.Registry.SetValue(m_RegKey, m_RegValDriver, DeviceID)
