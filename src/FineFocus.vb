@@ -220,12 +220,12 @@ Public Class FineFocus
 
     ' Appui sur le bouton ASCOM
     Private Sub ASCOM_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ASCOM.Click
-        Dim doi As Chooser = New Chooser() 'Il doit exister un objet chooser pour l'ASCOM - dont nous avons besoin pour la fenêtre qui s'affiche
+        Dim Choix As Chooser = New Chooser() 'Il doit exister un objet chooser pour l'ASCOM - dont nous avons besoin pour la fenêtre qui s'affiche
         Dim Sauve As String
 
-        doi.DeviceType = "Focuser"
+        Choix.DeviceType = "Focuser"
         Sauve = DeviceID
-        DeviceID = doi.Choose(DeviceID)
+        DeviceID = Choix.Choose(DeviceID)
         ' The Chooser returns an empty string when cancelled, so the previous driver is restored.
         If DeviceID = "" Then DeviceID = Sauve
 
