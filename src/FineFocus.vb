@@ -381,10 +381,8 @@ SUITE:
 
     Private Sub PositionToGo_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PositionToGo.TextChanged
         Dim NewValue As Integer
-        Dim Flag As Boolean
 
-        Flag = Integer.TryParse(PositionToGo.Text, NewValue)
-        If Flag = True Then
+        If Integer.TryParse(PositionToGo.Text, NewValue) Then
             ' A negative entry reverts the box to the last accepted target. Non-numeric text
             ' leaves the target unchanged.
             If NewValue >= 0 Then
